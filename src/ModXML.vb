@@ -370,7 +370,7 @@ Module ModXML
             Console.WriteLine("Depth:" + xmlRead.Depth.ToString) ' Depth of the node
             Console.WriteLine("Line Number:" + xmlRead.LineNumber.ToString)
             Console.WriteLine("Node Type:" + xmlRead.NodeType.ToString)
-            Console.WriteLine("Attribute Count:" + xmlRead.Value.ToString)
+            Console.WriteLine("Value:" + xmlRead.Value.ToString)
         End If
     End Sub
 
@@ -445,7 +445,7 @@ Module ModXML
             If Not xmlRead.IsStartElement() Then Exit Do
 
             ' Read the gender attribute of the element.
-            Dim gender = xmlRead.GetAttribute("gender")
+            Dim gender = xmlRead.GetAttribute("Gender")
 
             ' Go to the start of the next element
             xmlRead.Read()

@@ -15,14 +15,51 @@ Public Class LaunchpadTests
         If withExe Then IO.File.WriteAllText(IO.Path.Combine(folderPath, folder & ".exe"), "")
     End Sub
 
+    ''' <summary>
+    ''' Runs the call and returns the text of each message box that it shows. A timer started
+    ''' before the call reads Mono's message box and closes it.
+    ''' </summary>
+    Private Function MessagesOf(ByVal action As Action) As List(Of String)
+        Dim messages As New List(Of String)
+        Dim timer As New System.Windows.Forms.Timer() With {.Interval = 50}
+        AddHandler timer.Tick,
+            Sub()
+                For Each form As Form In Application.OpenForms.Cast(Of Form).ToList()
+                    messages.Add(form.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(form))
+                    form.Close()
+                Next
+            End Sub
+        timer.Start()
+        Try
+            action()
+        Finally
+            timer.Dispose()
+        End Try
+        Return messages
+    End Function
+
+    ''' <summary>
+    ''' Runs the call and returns the lines that it writes to the console.
+    ''' </summary>
+    Private Function ConsoleOf(ByVal action As Action) As String()
+        Dim original As IO.TextWriter = Console.Out
+        Dim output As New IO.StringWriter()
+        Console.SetOut(output)
+        Try
+            action()
+        Finally
+            Console.SetOut(original)
+        End Try
+        Return output.ToString().Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries)
+    End Function
+
     <Fact>
     Public Sub MainListsStartableProgramsAndKeepsTheSavedListInStep()
         Dim here As String = Application.StartupPath
         Dim rest As String = Mid(here, Len(IO.Path.GetPathRoot(here)) + 1)
         Dim listPath As String = IO.Path.Combine(here, "ProgramInit.xml")
         Dim fullPath As String = IO.Path.Combine(here, "D", "run.exe")
-        Dim original As IO.TextWriter = Console.Out
-        Dim output As New IO.StringWriter()
+        Dim printed As List(Of String)
         Dim saved As New List(Of String)
         Try
             WriteProgram("A", "Foo", True)
@@ -34,9 +71,7 @@ Public Class LaunchpadTests
             IO.File.WriteAllText(listPath, "<Programs>" &
                 "<Program Name=""Old""><ProgramPath>" & rest & "\Old\</ProgramPath><AutoLaunch>0</AutoLaunch><ProgramFullPath /></Program>" &
                 "<Program Name=""Full""><ProgramPath>" & rest & "\D</ProgramPath><AutoLaunch>1</AutoLaunch><ProgramFullPath>" & fullPath & "</ProgramFullPath></Program></Programs>")
-            Console.SetOut(output)
-            ModMain.Main()
-            Console.SetOut(original)
+            printed = New List(Of String)(ConsoleOf(AddressOf ModMain.Main))
 
             Dim xmlDocument As New XmlDocument()
             xmlDocument.Load(listPath)
@@ -44,14 +79,12 @@ Public Class LaunchpadTests
                 saved.Add(programNode.Attributes("Name").Value & " " & programNode.SelectSingleNode("ProgramPath").InnerText)
             Next
         Finally
-            Console.SetOut(original)
             For Each folder As String In {"A", "B", "C", "D"}
                 IO.Directory.Delete(IO.Path.Combine(here, folder), True)
             Next
             IO.File.Delete(listPath)
         End Try
 
-        Dim printed As New List(Of String)(output.ToString().Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries))
         printed.Sort()
         Assert.Equal({
             "Foo" & vbTab & here & "\A\A.exe" & vbTab & here & "\A\A.ico" & vbTab & "0",
@@ -93,5 +126,62 @@ Public Class LaunchpadTests
         Finally
             IO.File.Delete(listPath)
         End Try
+    End Sub
+    <Fact>
+    Public Sub WriteXMLWritesTheStudentRecord()
+        Dim path As String = IO.Path.Combine(Application.StartupPath, "myXmFile.xml")
+        Try
+            WriteXML()
+            Dim xmlDocument As New XmlDocument()
+            xmlDocument.Load(path)
+            Dim record As XmlNode = xmlDocument.SelectSingleNode("/Student/*[local-name()='RECORD']")
+            Assert.Equal("urn:record", record.NamespaceURI)
+            Assert.Equal("r", record.Prefix)
+            Assert.Equal("Student", record.SelectSingleNode("Name").InnerText)
+            Assert.Equal("Colony", record.SelectSingleNode("Address").InnerText)
+            Assert.Equal("bll", record.SelectSingleNode("Char").InnerText)
+        Finally
+            IO.File.Delete(path)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ReadXMLFamilyShowsEachMemberOfTheFamilyThatWriteXMLFamilyWrote()
+        Dim familyPath As String = IO.Path.Combine(Application.StartupPath, "family.xml")
+        Dim writtenPath As String = IO.Path.Combine(Application.StartupPath, "family2.xml")
+        Dim shipped As Byte() = IO.File.ReadAllBytes(familyPath)
+        Try
+            WriteXMLFamily()
+            Dim written As String = IO.File.ReadAllText(writtenPath)
+            Assert.Contains(vbLf & "    <Name Gender=""Male"">", written)
+            Assert.Contains(vbLf & "        <firstname>Dale</firstname>", written)
+            IO.File.Copy(writtenPath, familyPath, True)
+            Assert.Equal({"Gender: Male FirstName: Tom LastName: Smith", "Gender: Female FirstName: Dale LastName: Smith"},
+                MessagesOf(AddressOf ReadXMLFamily))
+        Finally
+            IO.File.WriteAllBytes(familyPath, shipped)
+            IO.File.Delete(writtenPath)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ReadXMLAndReadXML2PrintTheNodesOfBooks()
+        Dim lines() As String = ConsoleOf(AddressOf ReadXML)
+        Assert.Contains("Name:xml", lines)
+        Assert.Contains("Attribute Count:1", lines)
+        Assert.Contains("Node Type:XmlDeclaration", lines)
+        Assert.Equal("Value:version=""1.0""", lines.Last())
+
+        lines = ConsoleOf(AddressOf ReadXML2)
+        Assert.Contains("Declaration:xml", lines)
+        Assert.Contains("Element:book", lines)
+        Assert.Contains("Total Comments:1", lines)
+        Assert.Contains("Total Elements:3", lines)
+        Assert.Contains("Total Declaration:1", lines)
+    End Sub
+
+    <Fact>
+    Public Sub ReadXMLTestShowsTheSecondAttributeOfTheDeclaration()
+        Assert.Equal({"utf-8"}, MessagesOf(AddressOf ReadXMLTest))
     End Sub
 End Class
