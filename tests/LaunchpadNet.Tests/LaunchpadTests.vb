@@ -60,7 +60,8 @@ Public Class LaunchpadTests
         Dim listPath As String = IO.Path.Combine(here, "ProgramInit.xml")
         Dim fullPath As String = IO.Path.Combine(here, "D", "run.exe")
         Dim printed As List(Of String)
-        Dim saved As New List(Of String)
+        Dim savedNames As New List(Of String)
+        Dim savedPaths As New List(Of String)
         Try
             WriteProgram("A", "Foo", True)
             WriteProgram("B", "Foo", True)
@@ -76,7 +77,8 @@ Public Class LaunchpadTests
             Dim xmlDocument As New XmlDocument()
             xmlDocument.Load(listPath)
             For Each programNode As XmlNode In xmlDocument.SelectNodes("/Programs/Program")
-                saved.Add(programNode.Attributes("Name").Value & " " & programNode.SelectSingleNode("ProgramPath").InnerText)
+                savedNames.Add(programNode.Attributes("Name").Value)
+                savedPaths.Add(programNode.SelectSingleNode("ProgramPath").InnerText)
             Next
         Finally
             For Each folder As String In {"A", "B", "C", "D"}
@@ -92,12 +94,10 @@ Public Class LaunchpadTests
             "Full" & vbTab & fullPath & vbTab & IO.Path.GetDirectoryName(fullPath) & "\Default.ico" & vbTab & "1"}, printed)
         Assert.Equal(3, g_ProgramPos)
         ' The folders are scanned in no fixed order: either of A and B may take the name Foo(1).
-        saved.Sort()
-        Assert.Equal(3, saved.Count)
-        Assert.Matches("^Foo " & Text.RegularExpressions.Regex.Escape(rest) & "\\[AB]\\$", saved(0))
-        Assert.Matches("^Foo\(1\) " & Text.RegularExpressions.Regex.Escape(rest) & "\\[AB]\\$", saved(1))
-        Assert.NotEqual(saved(0).Substring(4), saved(1).Substring(7))
-        Assert.Equal("Full " & rest & "\D", saved(2))
+        savedNames.Sort()
+        savedPaths.Sort()
+        Assert.Equal({"Foo", "Foo(1)", "Full"}, savedNames)
+        Assert.Equal({rest & "\A\", rest & "\B\", rest & "\D"}, savedPaths)
     End Sub
 
     <Fact>
