@@ -127,6 +127,7 @@ Public Class LaunchpadTests
             IO.File.Delete(listPath)
         End Try
     End Sub
+
     <Fact>
     Public Sub WriteXMLWritesTheStudentRecord()
         Dim path As String = IO.Path.Combine(Application.StartupPath, "myXmFile.xml")
