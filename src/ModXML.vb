@@ -372,18 +372,23 @@ Module ModXML
             Console.WriteLine("Node Type:" + xmlRead.NodeType.ToString)
             Console.WriteLine("Value:" + xmlRead.Value.ToString)
         End If
+        xmlRead.Close()
     End Sub
 
     Public Sub ReadXMLTest()
         Dim xmlRead As New XmlTextReader(Application.StartupPath & "\testXML.xml")
-        xmlRead.XmlResolver = Nothing
-        xmlRead.Read() ' Read the xml document
-        If xmlRead.HasValue Then
-            xmlRead.MoveToElement() ' Move to node element of xml document
-            ' Item(1) is the second attribute of the current node and throws if there are fewer
-            ' than two.
-            MsgBox(xmlRead.Item(1).ToString)
-        End If
+        Try
+            xmlRead.XmlResolver = Nothing
+            xmlRead.Read() ' Read the xml document
+            If xmlRead.HasValue Then
+                xmlRead.MoveToElement() ' Move to node element of xml document
+                ' Item(1) is the second attribute of the current node and throws if there are fewer
+                ' than two.
+                MsgBox(xmlRead.Item(1).ToString)
+            End If
+        Finally
+            xmlRead.Close()
+        End Try
     End Sub
 
     Public Sub WriteXMLFamily()
@@ -468,8 +473,8 @@ Module ModXML
         ' Creating a instance for XMLTextReader
         Dim xmlRead As New XmlTextReader(Application.StartupPath & "\books.xml")
         xmlRead.XmlResolver = Nothing
-        ' Loop through all the values of xml file's nodes
-        While xmlRead.Read
+        ' Loop through all the values of xml file's nodes, and through the attributes of each node
+        While xmlRead.MoveToNextAttribute OrElse xmlRead.Read
             Select Case xmlRead.NodeType
                 ' Declaration
                 Case Xml.XmlNodeType.XmlDeclaration
@@ -517,6 +522,7 @@ Module ModXML
                     whiteSpaces += 1 ' Increase whitespace counter
             End Select
         End While
+        xmlRead.Close()
 
         ' Write all the xml counters to the console window
         Console.WriteLine("Total Comments:" + comments.ToString)
