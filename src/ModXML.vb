@@ -370,7 +370,7 @@ Module ModXML
             Console.WriteLine("Depth:" + xmlRead.Depth.ToString) ' Depth of the node
             Console.WriteLine("Line Number:" + xmlRead.LineNumber.ToString)
             Console.WriteLine("Node Type:" + xmlRead.NodeType.ToString)
-            Console.WriteLine("Value:" + xmlRead.Value.ToString)
+            Console.WriteLine("Value:" + xmlRead.Value)
         End If
         xmlRead.Close()
     End Sub
@@ -384,7 +384,7 @@ Module ModXML
                 xmlRead.MoveToElement() ' Move to node element of xml document
                 ' Item(1) is the second attribute of the current node and throws if there are fewer
                 ' than two.
-                MsgBox(xmlRead.Item(1).ToString)
+                MsgBox(xmlRead.Item(1))
             End If
         Finally
             xmlRead.Close()
@@ -479,46 +479,46 @@ Module ModXML
                 ' Declaration
                 Case Xml.XmlNodeType.XmlDeclaration
                     ' Write the name of xml node in console window
-                    Console.WriteLine("Declaration:" + xmlRead.Name.ToString)
+                    Console.WriteLine("Declaration:" + xmlRead.Name)
                     declarations += 1
                     ' Comment
                 Case XmlNodeType.Comment
                     ' Write the name of xml node in console window
-                    Console.WriteLine("Comment:" + xmlRead.Name.ToString)
+                    Console.WriteLine("Comment:" + xmlRead.Name)
                     comments += 1 ' Increase the comment counter
                     ' Attribute
                 Case XmlNodeType.Attribute
                     ' Write the name of xml node in console window
-                    Console.WriteLine("Attribute:" + xmlRead.Name.ToString)
+                    Console.WriteLine("Attribute:" + xmlRead.Name)
                     attributes += 1 ' Increase the attribute counter
                     ' Elements
                 Case XmlNodeType.Element
                     ' Write the name of xml node in console window
-                    Console.WriteLine("Element:" + xmlRead.Name.ToString)
+                    Console.WriteLine("Element:" + xmlRead.Name)
                     element += 1
 
                     ' Entity
                 Case XmlNodeType.Entity
                     ' Write the name of xml node in console window
-                    Console.WriteLine("Entity:" + xmlRead.Name.ToString)
+                    Console.WriteLine("Entity:" + xmlRead.Name)
                     entity += 1 ' Increase the entity counter
 
                     ' Process Instructions
                 Case XmlNodeType.ProcessingInstruction
                     ' Write the name of xml node in console window
-                    Console.WriteLine("Process Instruction:" + xmlRead.Name.ToString)
+                    Console.WriteLine("Process Instruction:" + xmlRead.Name)
                     process += 1 ' Increase process instruction counter
 
                     ' Document Type
                 Case XmlNodeType.DocumentType
                     ' Write the name of xml node in console window
-                    Console.WriteLine("Document:" + xmlRead.Name.ToString)
+                    Console.WriteLine("Document:" + xmlRead.Name)
                     document += 1
 
                     ' Whitespace
                 Case Xml.XmlNodeType.Whitespace
                     ' Write the name of xml node in console window
-                    Console.WriteLine("WhiteSpace:" + xmlRead.Name.ToString)
+                    Console.WriteLine("WhiteSpace:" + xmlRead.Name)
                     whiteSpaces += 1 ' Increase whitespace counter
             End Select
         End While
