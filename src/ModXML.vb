@@ -57,7 +57,7 @@ Module ModXML
 
             Dim PrgPos As Integer
             Dim ProgFolderPath As String
-            Dim verifyXmlContent As String
+            Dim programInfoPath As String
             Dim i As Integer
             Dim CurrentPos As Integer
             For PrgPos = 1 To l_ProgramName.GetUpperBound(0)
@@ -78,8 +78,8 @@ Module ModXML
                 ' DoEvents keeps the form responsive while many folders are scanned.
                 Application.DoEvents()
                 ProgFolderPath = CurrDriveLetter & CurrProgFolder & "\" & myProgramFolder.Name
-                verifyXmlContent = ProgFolderPath & "\ProgramInfo.xml"
-                If FileExists(verifyXmlContent) = True Then
+                programInfoPath = ProgFolderPath & "\ProgramInfo.xml"
+                If FileExists(programInfoPath) = True Then
                     'means it is a launchpad program
 
                     'Try To add it to now array
